@@ -1,0 +1,37 @@
+Namespace NavigationArea
+
+  Partial Public Class CTreeView
+    Inherits System.Windows.Forms.TreeView
+
+    'Form overrides dispose to clean up the component list.
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+      If disposing Then
+        If Not (components Is Nothing) Then
+          components.Dispose()
+        End If
+
+        If Not m_ContextMenu Is Nothing Then
+          If m_ContextMenu Is Me.ContextMenu Then
+            Me.ContextMenu = Nothing
+            m_ContextMenu.Dispose()
+            m_ContextMenu = Nothing
+          End If
+        End If
+      End If
+      MyBase.Dispose(disposing)
+    End Sub
+
+    'Required by the Windows Form Designer
+    Private components As System.ComponentModel.IContainer
+
+    'NOTE: The following procedure is required by the Windows Form Designer
+    'It can be modified using the Windows Form Designer.  
+    'Do not modify it using the code editor.
+    <System.Diagnostics.DebuggerStepThrough()> _
+    Private Sub InitializeComponent()
+      components = New System.ComponentModel.Container()
+    End Sub
+
+  End Class
+
+End Namespace
