@@ -268,7 +268,7 @@ Namespace NavigationArea
           Else
             If IsExpanded Then
               lImageDataIndex = 17
-              lImageExpIndex = 17
+              lImageExpIndex = 18
             Else
               lImageDataIndex = 11
               lImageExpIndex = 12
@@ -277,7 +277,7 @@ Namespace NavigationArea
         Case NodeDataSetStates.InvalidModified
           If lIsLeaf Then
             lImageDataIndex = 7
-            lImageExpIndex = 7
+            lImageExpIndex = 8
           Else
             If IsExpanded Then
               lImageDataIndex = 19
