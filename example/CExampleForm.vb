@@ -34,6 +34,7 @@ Public Class CExampleForm
     Text = "MIDETRA DTM GUI Controls example"
     Size = New Size(800, 560)
     m_ApplicationArea.Dock = DockStyle.Fill
+    m_ApplicationArea.SplitterWidth = 4
     m_ApplicationArea.Mediator = Me
     m_NavigationArea.Dock = DockStyle.Left
     m_NavigationArea.Width = 260
