@@ -117,6 +117,8 @@ Public Class CNavigationAreaTests
     lSelect.NavigationNode = m_Server.Mirror.GetGroup("Calibration")
     lArea.UpdateGUI(lSelect)
     Assert.Equal("Limits", lArea.TreeView.SelectedNode.Key)
+    Node(lArea, "Calibration").Expand()
+    Assert.False(Node(lArea, "Calibration").IsExpanded)
   End Sub
 
   <Fact>
@@ -129,6 +131,9 @@ Public Class CNavigationAreaTests
     lArea.TreeView.SelectedNode = Node(lArea, "Service")
     SetUserLevel(lArea, 0)
     Assert.Equal("Limits", lArea.TreeView.SelectedNode.Key)
+
+    SetUserLevel(lArea, 2)
+    Assert.False(Node(lArea, "Calibration").Locked)
   End Sub
 
   <Fact>
