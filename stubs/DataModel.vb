@@ -39,7 +39,7 @@ Namespace DataModel
         m_Tables(lTable.GetAttribute("Name")) = lEntries
       Next
       Dim lApplicationPath As String = IO.Path.GetDirectoryName(IO.Path.GetFullPath(aDataSetFile))
-      m_Mirror = New CMirror(New CGroup(DirectCast(lRoot.SelectSingleNode("Group"), XmlElement), Nothing), New CEnvironment(lApplicationPath))
+      m_Mirror = New CMirror(New CGroup(DirectCast(lRoot.SelectSingleNode("Group"), XmlElement)), New CEnvironment(lApplicationPath))
     End Sub
 
     Friend Shared Function GetFlag(ByVal aElement As XmlElement, ByVal aName As String) As Boolean
@@ -168,14 +168,12 @@ Namespace DataModel
     Implements IGUINavigationNode
 
     Private m_Element As XmlElement
-    Private m_Parent As CGroup
     Private m_Children As New List(Of CGroup)
     Private m_Parameters As New ArrayList
     Private m_State As ParameterState
 
-    Public Sub New(ByVal aElement As XmlElement, ByVal aParent As CGroup)
+    Public Sub New(ByVal aElement As XmlElement)
       m_Element = aElement
-      m_Parent = aParent
       If aElement.GetAttribute("State") <> "" Then
         m_State = DirectCast([Enum].Parse(GetType(ParameterState), aElement.GetAttribute("State")), ParameterState)
       End If
@@ -183,7 +181,7 @@ Namespace DataModel
         m_Parameters.Add(New CParameter(lParameter, Me))
       Next
       For Each lGroup As XmlElement In aElement.SelectNodes("Group")
-        m_Children.Add(New CGroup(lGroup, Me))
+        m_Children.Add(New CGroup(lGroup))
       Next
     End Sub
 

@@ -28,7 +28,6 @@ Namespace ICS.DTM.GUI.ParameterGrid
     Implements IGUIDataControl
 
     Private m_Notification As IParamViewNotification
-    Private m_Node As IGUINavigationNode
     Private m_UserLevel As Integer
     Private m_StatusImages As Dictionary(Of ParameterState, Image)
     Private m_SourceImages As Dictionary(Of ParameterSource, Image)
@@ -44,7 +43,6 @@ Namespace ICS.DTM.GUI.ParameterGrid
                    ByVal aStatusImages As Dictionary(Of ParameterState, Image), ByVal aSourceImages As Dictionary(Of ParameterSource, Image), _
                    ByVal aValueImages As Dictionary(Of String, Icon), ByVal aConfigurationEntries As Hashtable)
       m_Notification = aNotification
-      m_Node = aNode
       m_UserLevel = aUserLevel
       m_StatusImages = aStatusImages
       m_SourceImages = aSourceImages
@@ -197,8 +195,7 @@ Namespace ICS.DTM.GUI.ParameterGrid
     End Property
 
     Public Sub Initialize(ByVal aExternalControl As IGUIExternalControl) Implements IGUIDataControl.Initialize
-      m_Node = aExternalControl.Node
-      SetNodeItems(m_Node.GetNodeItems())
+      SetNodeItems(aExternalControl.Node.GetNodeItems())
     End Sub
 
     ''' <summary>
