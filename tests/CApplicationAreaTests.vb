@@ -313,16 +313,33 @@ Public Class CApplicationAreaTests
   End Sub
 
   <Fact>
-  Public Sub CompletedLayoutSizesTheGridAboveTheView()
+  Public Sub CompletedLayoutSizesThePanelBesideTheFilledOneToItsContent()
     Dim lArea As CApplicationArea = SampleArea()
     Dim lForm As Form = Show(lArea)
+    lForm.ClientSize = New Size(400, 120)
+    Pump()
     SelectGroup(lArea, m_Server, "Identification")
-
     Pump()
 
-    ' The grid's small preferred height is raised to the splitter's minimum size.
+    ' The grid's preferred height does not leave the view its minimum size, and the rest is below
+    ' the minimum, so the grid gets the splitter's minimum size.
     Assert.Equal(65, Panel(lArea, "pnlParameterGrid").Height)
     lForm.Dispose()
+
+    ' A view laid out Left gets its preferred width, one laid out Top its preferred height.
+    For Each lViewOption As String In {"Left", "Top"}
+      Dim lServer As CDataServer = ViewServer(lViewOption, "MIDETRA.Example.View")
+      lArea = ApplicationArea(m_Mediator, lServer, Nothing)
+      lForm = Show(lArea)
+      SelectGroup(lArea, lServer, "G")
+      Pump()
+
+      Dim lPanel As CApplPanel = Panel(lArea, "pnlExternControl")
+      Dim lPreferred As Size = View(lArea).PreferredSize
+      Assert.Equal(If(lViewOption = "Left", lPreferred.Width, lPreferred.Height), If(lViewOption = "Left", lPanel.Width, lPanel.Height))
+      Assert.True(lPreferred.Height > 65)
+      lForm.Dispose()
+    Next
   End Sub
 
 End Class

@@ -40,6 +40,19 @@ Public Class CNavigationAreaTests
   End Sub
 
   <Fact>
+  Public Sub ASecondStructureShowsNoSubgroupThatItsModelLacks()
+    Dim lArea As CNavigationArea = NavigationArea(m_Mediator, ServerOf("<DataSet><Group Key='Device'><Group Key='Diagnosis' VisibleFrom='1'><Group Key='Trend'/></Group></Group></DataSet>"))
+    SetUserLevel(lArea, 1)
+    SetUserLevel(lArea, 0)
+
+    SetStructure(lArea, ServerOf("<DataSet><Group Key='Device'><Group Key='Diagnosis' VisibleFrom='1'/></Group></DataSet>"))
+    SetUserLevel(lArea, 1)
+
+    Assert.Equal("Diagnosis", Keys(Node(lArea, "Device").Nodes))
+    Assert.Equal(0, Node(lArea, "Diagnosis").Nodes.Count)
+  End Sub
+
+  <Fact>
   Public Sub StructureWithoutRootAnswersErrorWithAMessage()
     Dim lArea As New CNavigationArea With {.Mediator = m_Mediator}
     Dim lResult As CGUIEventData.eResult = lArea.UpdateGUI(New CNavigationAreaEventData(RemoteFunctions.NavigationSetTreeViewStructure, m_Server))

@@ -114,12 +114,19 @@ Public Module TestSupport
   Public Function NavigationArea(ByVal aMediator As IGUIMediator, ByVal aServer As CDataServer, Optional ByVal aConfiguration As Hashtable = Nothing) As CNavigationArea
     Dim lArea As New CNavigationArea()
     lArea.Mediator = aMediator
+    SetStructure(lArea, aServer, aConfiguration)
+    Return lArea
+  End Function
+
+  ''' <summary>
+  ''' NavigationSetTreeViewStructure with the data model's root group, as the host sends it.
+  ''' </summary>
+  Public Sub SetStructure(ByVal aArea As CNavigationArea, ByVal aServer As CDataServer, Optional ByVal aConfiguration As Hashtable = Nothing)
     Dim lStructure As New CNavigationAreaEventData(RemoteFunctions.NavigationSetTreeViewStructure, aServer, aServer.OnlineMode)
     lStructure.NavigationNode = aServer.Mirror.GetRootGroupOfFunction(Nothing)
     lStructure.ConfigurationEntries = aConfiguration
-    lArea.UpdateGUI(lStructure)
-    Return lArea
-  End Function
+    aArea.UpdateGUI(lStructure)
+  End Sub
 
   Public Function ApplicationArea(ByVal aMediator As IGUIMediator, ByVal aServer As CDataServer, ByVal aConfiguration As Hashtable) As CApplicationArea
     Dim lArea As New CApplicationArea()

@@ -90,6 +90,14 @@ Namespace ApplicationArea
 
 #Region " Methods "
     ''' <summary>
+    ''' The size of the content: the data control's form control's preferred size.
+    ''' </summary>
+    Public Overrides Function GetPreferredSize(ByVal aProposedSize As Size) As Size
+      If m_DataControl Is Nothing OrElse m_DataControl.FormControl Is Nothing Then Return MyBase.GetPreferredSize(aProposedSize)
+      Return m_DataControl.FormControl.PreferredSize
+    End Function
+
+    ''' <summary>
     ''' False when the data control refuses to close.
     ''' </summary>
     Public Function Close() As Boolean

@@ -331,6 +331,7 @@ Public Class CNavigationArea
     Private Function BuildTreeView(ByVal aNodeData As IGUINavigationNode) As Boolean
         'Clear objects and collection
         TreeView1.Nodes.Clear()
+        m_InvisibleNodes.Clear()
 
         'Creates root node
         Dim rootTreeNode As CTreeNode = New CTreeNode(aNodeData.Key, 0)
