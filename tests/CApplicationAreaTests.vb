@@ -335,9 +335,9 @@ Public Class CApplicationAreaTests
       Pump()
 
       Dim lPanel As CApplPanel = Panel(lArea, "pnlExternControl")
-      Dim lPreferred As Size = View(lArea).PreferredSize
-      Assert.Equal(If(lViewOption = "Left", lPreferred.Width, lPreferred.Height), If(lViewOption = "Left", lPanel.Width, lPanel.Height))
-      Assert.True(lPreferred.Height > 65)
+      Dim lPreferred As Integer = If(lViewOption = "Left", View(lArea).PreferredSize.Width, View(lArea).PreferredSize.Height)
+      Assert.True(lPreferred > 65)
+      Assert.Equal(lPreferred, If(lViewOption = "Left", lPanel.Width, lPanel.Height))
       lForm.Dispose()
     Next
   End Sub
