@@ -38,10 +38,12 @@ Public Class CApplicationArea
     m_GUIDataServer = Nothing
     m_GUIMirror = Nothing
     If Not m_ValueImageList Is Nothing Then
+      DisposeIcons(m_ValueImageList.Values)
       m_ValueImageList.Clear()
       m_ValueImageList = Nothing
     End If
     If Not m_ParameterImageList Is Nothing Then
+      DisposeIcons(m_ParameterImageList.Values)
       m_ParameterImageList.Clear()
       m_ParameterImageList = Nothing
     End If
@@ -904,6 +906,15 @@ Public Class CApplicationArea
     Return New Icon(aPath)
   End Function
 
+  ''' <summary>
+  ''' Releases the icons that GetTableIconByPath loaded into a table; a missing file left Nothing.
+  ''' </summary>
+  Private Sub DisposeIcons(ByVal aIcons As ICollection)
+    For Each lIcon As Icon In aIcons
+      If Not lIcon Is Nothing Then lIcon.Dispose()
+    Next
+  End Sub
+
   Private Sub SetConfiguration(ByVal aConfEntries As Hashtable, ByVal applPath As String)
     ' Keys are matched case-sensitively and values are trimmed. Booleans are accepted only as
     ' "true" or "false" in any letter case; any other text counts as an invalid value.
@@ -1129,8 +1140,14 @@ Public Class CApplicationArea
       Case CGUIEventData.Keys.Configuration
         Dim data As CApplAreaEventData = DirectCast(aEventData, CApplAreaEventData)
         Me.m_bOnlineMode = data.OnlineMode
-        If Not Me.m_ValueImageList Is Nothing Then Me.m_ValueImageList.Clear()
-        If Not Me.m_ParameterImageList Is Nothing Then Me.m_ParameterImageList.Clear()
+        If Not Me.m_ValueImageList Is Nothing Then
+          Me.DisposeIcons(Me.m_ValueImageList.Values)
+          Me.m_ValueImageList.Clear()
+        End If
+        If Not Me.m_ParameterImageList Is Nothing Then
+          Me.DisposeIcons(Me.m_ParameterImageList.Values)
+          Me.m_ParameterImageList.Clear()
+        End If
 
         Me.m_ValueImageList = New Dictionary(Of String, Icon)
         Me.m_ParameterImageList = New Hashtable
