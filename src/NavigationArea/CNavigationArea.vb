@@ -515,50 +515,50 @@ Public Class CNavigationArea
         ' Menu items are addressed by position. These indices must match the order of the menu
         ' built by CTreeView and the cases in TreeView1_ContextMenuClick.
         Dim items As Menu.MenuItemCollection = TreeView1.ContextMenu.MenuItems
-        items(0).Visible = Not m_FormattedUILabelExists
-        items(1).Visible = Not m_FormattedUILabelExists
+        items(CTreeView.MenuItemsId.NodeHelp).Visible = Not m_FormattedUILabelExists
+        items(CTreeView.MenuItemsId.SeparatorHelp).Visible = Not m_FormattedUILabelExists
 
         ' The help popup shows the node's tooltip text, so help is enabled only when there is
         ' some. aSelectedTreeNode must not be Nothing.
-        items(0).Enabled = Not String.IsNullOrEmpty(aSelectedTreeNode.ToolTipText)
+        items(CTreeView.MenuItemsId.NodeHelp).Enabled = Not String.IsNullOrEmpty(aSelectedTreeNode.ToolTipText)
         ' Communication requests are disabled in offline mode
-        items(2).Enabled = (Not abOnlineMode AndAlso _
+        items(CTreeView.MenuItemsId.ReadAll).Enabled = (Not abOnlineMode AndAlso _
                                            IsNodeReadable(aDataSetRootNode, _
                                            NodeChildOption.CurrentAndSiblings, _
                                            aLocked, _
                                            aDisabled, _
                                            aCommunicationIsSet, _
                                            aUserLevel))
-        items(4).Enabled = (IsNodeReadable(aSelectedTreeNode, _
+        items(CTreeView.MenuItemsId.ReadNodeAndChilds).Enabled = (IsNodeReadable(aSelectedTreeNode, _
                                            NodeChildOption.CurrentAndSiblings, _
                                            aLocked, _
                                            aDisabled, _
                                            aCommunicationIsSet, _
                                            aUserLevel))
-        items(3).Enabled = (IsNodeReadable(aSelectedTreeNode, _
+        items(CTreeView.MenuItemsId.ReadNodeOnly).Enabled = (IsNodeReadable(aSelectedTreeNode, _
                                            NodeChildOption.OnlyCurrent, _
                                            aLocked, _
                                            aDisabled, _
                                            aCommunicationIsSet, _
                                            aUserLevel))
 
-        ' Items 2 and 6 act on the data set from aDataSetRootNode and are enabled only while
-        ' abOnlineMode is False. Items 3 and 7 use OnlyCurrent, and items 4 and 8 use
+        ' ReadAll and WriteAll act on the data set from aDataSetRootNode and are enabled only while
+        ' abOnlineMode is False. The NodeOnly items use OnlyCurrent, and the NodeAndChilds items use
         ' CurrentAndSiblings, on the selected group.
-        items(6).Enabled = (Not abOnlineMode AndAlso _
+        items(CTreeView.MenuItemsId.WriteAll).Enabled = (Not abOnlineMode AndAlso _
                                             IsNodeWriteable(aDataSetRootNode, _
                                             NodeChildOption.CurrentAndSiblings, _
                                             aLocked, _
                                             aDisabled, _
                                             aCommunicationIsSet, _
                                             aUserLevel))
-        items(8).Enabled = (IsNodeWriteable(aSelectedTreeNode, _
+        items(CTreeView.MenuItemsId.WriteNodeAndChilds).Enabled = (IsNodeWriteable(aSelectedTreeNode, _
                                             NodeChildOption.CurrentAndSiblings, _
                                             aLocked, _
                                             aDisabled, _
                                             aCommunicationIsSet, _
                                             aUserLevel))
-        items(7).Enabled = (IsNodeWriteable(aSelectedTreeNode, _
+        items(CTreeView.MenuItemsId.WriteNodeOnly).Enabled = (IsNodeWriteable(aSelectedTreeNode, _
                                             NodeChildOption.OnlyCurrent, _
                                             aLocked, _
                                             aDisabled, _
@@ -927,10 +927,11 @@ Public Class CNavigationArea
         If Not m_GUIMirror Is Nothing Then selectedTreeNode = m_GUIMirror.GetGroup(selectedCTreeNode.Key)
 
         Select Case (clickedMenuItem.Index())
-            Case 0 ' Help
+            Case CTreeView.MenuItemsId.NodeHelp
                 ShowPopupHelp(TreeView1, e.Node)
             ' These indices must match the items enabled in SetContextMenuItemsEnableState.
-            Case 2, 3, 4, 6, 7, 8 ' Communication requests
+            Case CTreeView.MenuItemsId.ReadAll, CTreeView.MenuItemsId.ReadNodeOnly, CTreeView.MenuItemsId.ReadNodeAndChilds, _
+                 CTreeView.MenuItemsId.WriteAll, CTreeView.MenuItemsId.WriteNodeOnly, CTreeView.MenuItemsId.WriteNodeAndChilds
                 Dim communicationRequest As GuiCommunicationRequest = TreeView1.GetGuiCommunicationRequestByMenuItem(clickedMenuItem)
                 SendCommunicationRequest(communicationRequest, selectedTreeNode, Nothing)
             Case Else  ' call from any other submenu item, no processing required, was handled already by the context menu

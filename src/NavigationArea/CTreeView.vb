@@ -175,17 +175,16 @@ Namespace NavigationArea
 
       If lValues Is Nothing Then Return False
 
-      ' The positions follow MenuItemsId, where ReadNodeOnly is 3 and ReadNodeAndChilds is 4. The
-      ' keys are not in menu order, so each text is located with Array.IndexOf. The returned array
-      ' is assumed to be ordered like lKeys.
+      ' The keys are not in menu order, so each text is located with Array.IndexOf. The returned
+      ' array is assumed to be ordered like lKeys.
       With m_ContextMenu.MenuItems
-        .Item(0).Text = lValues(Array.IndexOf(lKeys, "GuiTbOpenHelpToolTip"))
-        .Item(2).Text = lValues(Array.IndexOf(lKeys, "GuiNaContMenReadAll"))
-        .Item(4).Text = lValues(Array.IndexOf(lKeys, "GuiNaContMenReadNodeChilds"))
-        .Item(3).Text = lValues(Array.IndexOf(lKeys, "GuiNaContMenReadNodeOnly"))
-        .Item(6).Text = lValues(Array.IndexOf(lKeys, "GuiNaContMenWriteAll"))
-        .Item(8).Text = lValues(Array.IndexOf(lKeys, "GuiNaContMenWriteNodeChilds"))
-        .Item(7).Text = lValues(Array.IndexOf(lKeys, "GuiNaContMenWriteNodeOnly"))
+        .Item(MenuItemsId.NodeHelp).Text = lValues(Array.IndexOf(lKeys, "GuiTbOpenHelpToolTip"))
+        .Item(MenuItemsId.ReadAll).Text = lValues(Array.IndexOf(lKeys, "GuiNaContMenReadAll"))
+        .Item(MenuItemsId.ReadNodeAndChilds).Text = lValues(Array.IndexOf(lKeys, "GuiNaContMenReadNodeChilds"))
+        .Item(MenuItemsId.ReadNodeOnly).Text = lValues(Array.IndexOf(lKeys, "GuiNaContMenReadNodeOnly"))
+        .Item(MenuItemsId.WriteAll).Text = lValues(Array.IndexOf(lKeys, "GuiNaContMenWriteAll"))
+        .Item(MenuItemsId.WriteNodeAndChilds).Text = lValues(Array.IndexOf(lKeys, "GuiNaContMenWriteNodeChilds"))
+        .Item(MenuItemsId.WriteNodeOnly).Text = lValues(Array.IndexOf(lKeys, "GuiNaContMenWriteNodeOnly"))
       End With
 
       ' The menu is re-attached only when one is already attached, so a menu that MouseDown
