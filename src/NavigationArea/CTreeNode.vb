@@ -257,47 +257,47 @@ Namespace NavigationArea
       ' A node with no children counts as a leaf, so adding children requires a fresh image
       ' update.
       Dim lIsLeaf As Boolean = Nodes.Count = 0
-      lImageDataIndex = 1
-      lImageExpIndex = 2
+      lImageDataIndex = GroupTreeNodeStates.nsInitial
+      lImageExpIndex = GroupTreeNodeStates.nsInitialSelected
 
       Select Case m_DataSetState
         Case NodeDataSetStates.ValidModified
           If lIsLeaf Then
-            lImageDataIndex = 5
-            lImageExpIndex = 6
+            lImageDataIndex = GroupTreeNodeStates.nsLeafValidModified
+            lImageExpIndex = GroupTreeNodeStates.nsLeafValidModifiedSelected
           Else
             If IsExpanded Then
-              lImageDataIndex = 17
-              lImageExpIndex = 18
+              lImageDataIndex = GroupTreeNodeStates.nsExpandedValidModified
+              lImageExpIndex = GroupTreeNodeStates.nsExpandedValidModifiedSelected
             Else
-              lImageDataIndex = 11
-              lImageExpIndex = 12
+              lImageDataIndex = GroupTreeNodeStates.nsCollapsedValidModified
+              lImageExpIndex = GroupTreeNodeStates.nsCollapsedValidModifiedSelected
             End If
           End If
         Case NodeDataSetStates.InvalidModified
           If lIsLeaf Then
-            lImageDataIndex = 7
-            lImageExpIndex = 8
+            lImageDataIndex = GroupTreeNodeStates.nsLeafInvalidModified
+            lImageExpIndex = GroupTreeNodeStates.nsLeafInvalidModifiedSelected
           Else
             If IsExpanded Then
-              lImageDataIndex = 19
-              lImageExpIndex = 20
+              lImageDataIndex = GroupTreeNodeStates.nsExpandedInvalidModified
+              lImageExpIndex = GroupTreeNodeStates.nsExpandedInvalidModifiedSelected
             Else
-              lImageDataIndex = 13
-              lImageExpIndex = 14
+              lImageDataIndex = GroupTreeNodeStates.nsCollapsedInvalidModified
+              lImageExpIndex = GroupTreeNodeStates.nsCollapsedInvalidModifiedSelected
             End If
           End If
         Case Else
           If lIsLeaf Then
-            lImageDataIndex = 3
-            lImageExpIndex = 4
+            lImageDataIndex = GroupTreeNodeStates.nsLeafInitial
+            lImageExpIndex = GroupTreeNodeStates.nsLeafInitialSelected
           Else
             If IsExpanded Then
-              lImageDataIndex = 15
-              lImageExpIndex = 16
+              lImageDataIndex = GroupTreeNodeStates.nsExpandedInitial
+              lImageExpIndex = GroupTreeNodeStates.nsExpandedInitialSelected
             Else
-              lImageDataIndex = 9
-              lImageExpIndex = 10
+              lImageDataIndex = GroupTreeNodeStates.nsCollapsedInitial
+              lImageExpIndex = GroupTreeNodeStates.nsCollapsedInitialSelected
             End If
           End If
       End Select
