@@ -1177,7 +1177,7 @@ Public Class CApplicationArea
       Case CGUIEventData.Keys.NodeSendCycle
         Dim data As CGUIControlEventData = DirectCast(aEventData, CGUIControlEventData)
         If Not data Is Nothing Then
-          Dim done As Boolean = Me.UpdateNodeItemStates(data.CyclicUpdate)
+          Me.UpdateNodeItemStates(data.CyclicUpdate)
         End If
       Case CGUIEventData.Keys.ParameterActionStarting
         ' The flag must be set before UpdateEnabled so that the disable gets past the
@@ -1226,12 +1226,12 @@ Public Class CApplicationArea
       Case CGUIEventData.Keys.UpdateParameters
         'first check edited data controls, and than their data source
         '---------------------------------------------------------------------------------------------
-        Dim isSuccess As Boolean = Me.UpdateParameters()
+        Me.UpdateParameters()
         Me.UpdateTabStop()
       Case CGUIEventData.Keys.ValidateParameters
         'simply check edited parameter
         '---------------------------------------------------------------------------------------------
-        Dim isSuccess As Boolean = Me.ValidateParameters()
+        Me.ValidateParameters()
 
       Case CGUIEventData.Keys.ViewClosing
         'close connection open connections and hide panels witch contains extern open\close logic

@@ -152,7 +152,7 @@ Public Class CNavigationArea
         If found = False Then
             ChangedGUI(New CGUIControlEventData("No language text defined", _
                                                 Reflection.MethodBase.GetCurrentMethod()), _
-                                                DirectCast(Me, IGUIColleague))
+                                                Me)
         End If
     End Sub
 
@@ -273,7 +273,7 @@ Public Class CNavigationArea
                         ' False is accepted but changes nothing; the theme is only ever removed
                         ' here.
                         If CType(parVal, Boolean) Then
-                            Dim ok As Boolean = CGUIHelpers.SetNoWindowTheme(TreeView1.Handle)
+                            CGUIHelpers.SetNoWindowTheme(TreeView1.Handle)
                         End If
                         bDone = True
                     End If
@@ -315,14 +315,14 @@ Public Class CNavigationArea
                                 String.Format(CGUIMessages(CGUIMessages.Keys.UnknownConfigurationParameter), tableName, parKey), _
                                 Reflection.MethodBase.GetCurrentMethod(), _
                                 MIDETRA.DTM.[Global].Tracing.ITracer.RTSeverity.Warning), _
-                                DirectCast(Me, IGUIColleague))
+                                Me)
                 Else
                     ' Configuration parameter has an invalid value!
                     ChangedGUI(New CGUIControlEventData( _
                                 String.Format(CGUIMessages(CGUIMessages.Keys.InvalidConfigurationParameters), tableName, parKey), _
                                 Reflection.MethodBase.GetCurrentMethod(), _
                                 MIDETRA.DTM.[Global].Tracing.ITracer.RTSeverity.Error), _
-                                DirectCast(Me, IGUIColleague))
+                                Me)
                 End If
             End If
         Next
@@ -570,8 +570,7 @@ Public Class CNavigationArea
     Private Sub ShowPopupHelp(ByVal aTreeView As CTreeView, _
                               ByVal aSelectedTreeNode As TreeNode)
         Dim screenPoint As Point = Control.MousePosition
-        Dim screenPos As New Point(screenPoint.X, Control.MousePosition.Y)
-        Dim posTreeview As Point = TreeView1.PointToClient(screenPos)
+        Dim posTreeview As Point = TreeView1.PointToClient(screenPoint)
         Dim nodeLocation As Point = aSelectedTreeNode.Bounds.Location
         Dim nodeSize As Size = aSelectedTreeNode.Bounds.Size
         ' The popup goes below the node, at the mouse's X. Y is the node top plus 1.5 node
@@ -683,7 +682,7 @@ Public Class CNavigationArea
                     ChangedGUI(New CGUIControlEventData( _
                                 "ChangeEvents.NavigationSetTreeViewStructure: No root node.", _
                                 Reflection.MethodBase.GetCurrentMethod()), _
-                                DirectCast(Me, IGUIColleague))
+                                Me)
                     Return CGUIEventData.eResult.rError
                 End If
 
@@ -718,7 +717,7 @@ Public Class CNavigationArea
                     ChangedGUI(New CGUIControlEventData( _
                                 "ChangeEvents.SetLanguage: No root node.", _
                                 Reflection.MethodBase.GetCurrentMethod()), _
-                                DirectCast(Me, IGUIColleague))
+                                Me)
                     Return CGUIEventData.eResult.rError
                 End If
                 ' Updates nodes of language changes and visibility changes
@@ -729,7 +728,7 @@ Public Class CNavigationArea
                     ChangedGUI(New CGUIControlEventData( _
                                 "ChangeEvents.NavigationUpdateNodeStates: No root node.", _
                                 Reflection.MethodBase.GetCurrentMethod()), _
-                                DirectCast(Me, IGUIColleague))
+                                Me)
                     Return CGUIEventData.eResult.rError
                 End If
 
@@ -774,7 +773,7 @@ Public Class CNavigationArea
     Private Sub ChangedGUIHiddenChanged(ByVal aHidden As Boolean)
         Dim colNavEventData As CNavigationAreaEventData = New CNavigationAreaEventData(RemoteFunctions.NavigationHiddenChanged)
         colNavEventData.Hidden = aHidden
-        Dim eResult As CGUIEventData.eResult = ChangedGUI(colNavEventData, DirectCast(Me, IGUIColleague))
+        Dim eResult As CGUIEventData.eResult = ChangedGUI(colNavEventData, Me)
         If eResult = CGUIEventData.eResult.rOk Then
             m_LastWidth = Me.Width
             m_Hidden = colNavEventData.Hidden
@@ -795,7 +794,7 @@ Public Class CNavigationArea
             colNavEventData.SelectedNodeKey = aSelectedNode.Key
         End If
 
-        Dim eResult As CGUIEventData.eResult = ChangedGUI(colNavEventData, DirectCast(Me, IGUIColleague))
+        Dim eResult As CGUIEventData.eResult = ChangedGUI(colNavEventData, Me)
         If eResult = CGUIEventData.eResult.rOk Then
             Return True
         End If
@@ -811,7 +810,7 @@ Public Class CNavigationArea
             colNavEventData.SelectedNodeKey = aSelectedNode.Key
         End If
 
-        Dim eResult As CGUIEventData.eResult = ChangedGUI(colNavEventData, DirectCast(Me, IGUIColleague))
+        Dim eResult As CGUIEventData.eResult = ChangedGUI(colNavEventData, Me)
         If eResult = CGUIEventData.eResult.rOk Then
             Return True
         End If
@@ -832,31 +831,24 @@ Public Class CNavigationArea
     End Sub
 
     Private Sub CNavigationArea_ShowToolTipsChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.ShowToolTipsChanged
-        Dim navarea As CNavigationArea = DirectCast(sender, CNavigationArea)
-        ToolTip1.Active = navarea.ShowToolTips
+        ToolTip1.Active = ShowToolTips
         TreeView1.SetTreeViewToolTip(ToolTip1.Active)
     End Sub
 
     Private Sub CNavigationArea_BackColorChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.BackColorChanged
-        Dim navarea As CNavigationArea = DirectCast(sender, CNavigationArea)
-
-        TreeView.BackColor = navarea.BackColor
+        TreeView.BackColor = BackColor
     End Sub
 
     Private Sub CNavigationArea_FontChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.FontChanged
-        Dim navarea As CNavigationArea = DirectCast(sender, CNavigationArea)
-
-        TreeView.Font = navarea.Font
+        TreeView.Font = Font
     End Sub
 
     Private Sub CNavigationArea_ForeColorChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.ForeColorChanged
-        Dim navarea As CNavigationArea = DirectCast(sender, CNavigationArea)
-
-        TreeView.ForeColor = navarea.ForeColor
+        TreeView.ForeColor = ForeColor
     End Sub
 
     Private Sub CNavigationArea_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Disposed
-        ChangedGUI(New CGUIControlEventData("", Reflection.MethodBase.GetCurrentMethod(), MIDETRA.DTM.[Global].Tracing.ITracer.RTSeverity.None), DirectCast(Me, IGUIColleague))
+        ChangedGUI(New CGUIControlEventData("", Reflection.MethodBase.GetCurrentMethod(), MIDETRA.DTM.[Global].Tracing.ITracer.RTSeverity.None), Me)
     End Sub
 
 

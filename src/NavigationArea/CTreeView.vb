@@ -58,7 +58,6 @@ Namespace NavigationArea
     Public Event ContextMenuClick(ByVal sender As Object, ByVal e As TreeViewEventArgs)
 
     Private Sub PostInitializeComponent()
-      Dim ix As Integer = -1
       Dim lMenuItem As CMenuItem
       ' Every text starts with a tab.
       Dim lText As String = vbTab
@@ -75,31 +74,31 @@ Namespace NavigationArea
       ' MenuItemsId order, so each item's Index equals its MenuItemsId value.
       ' GetGuiCommunicationRequestByMenuItem and GetDictionaryText rely on this order, so new
       ' items must go in the same order as MenuItemsId.
-      ix = ContextMenu.MenuItems.Add(CInt(MenuItemsId.NodeHelp), lMenuItem)
+      ContextMenu.MenuItems.Add(MenuItemsId.NodeHelp, lMenuItem)
       '- Separator
       lMenuItem = New CMenuItem("-", clickEventHandler)
-      ix = ContextMenu.MenuItems.Add(CInt(MenuItemsId.SeparatorHelp), lMenuItem)
+      ContextMenu.MenuItems.Add(MenuItemsId.SeparatorHelp, lMenuItem)
       '- Complete Upload
       lMenuItem = New CMenuItem(lText + "Complete Upload from device", clickEventHandler)
-      ix = ContextMenu.MenuItems.Add(lMenuItem)
+      ContextMenu.MenuItems.Add(lMenuItem)
       '- Incomplete Upload
       lMenuItem = New CMenuItem(lText + "Read current directory from device", clickEventHandler)
-      ix = ContextMenu.MenuItems.Add(lMenuItem)
+      ContextMenu.MenuItems.Add(lMenuItem)
       '- Incomplete Upload
       lMenuItem = New CMenuItem(lText + "Read current directory (sub) from device", clickEventHandler)
-      ix = ContextMenu.MenuItems.Add(lMenuItem)
+      ContextMenu.MenuItems.Add(lMenuItem)
       '- Separator
       lMenuItem = New CMenuItem("-", clickEventHandler)
-      ix = ContextMenu.MenuItems.Add(lMenuItem)
+      ContextMenu.MenuItems.Add(lMenuItem)
       '- Complete Download
       lMenuItem = New CMenuItem(lText + "Complete Download to device", clickEventHandler)
-      ix = ContextMenu.MenuItems.Add(lMenuItem)
+      ContextMenu.MenuItems.Add(lMenuItem)
       '- Incomplete Download
       lMenuItem = New CMenuItem(lText + "Write current directory to device", clickEventHandler)
-      ix = ContextMenu.MenuItems.Add(lMenuItem)
+      ContextMenu.MenuItems.Add(lMenuItem)
       '- Incomplete Download
       lMenuItem = New CMenuItem(lText + "Write current directory (sub) to device", clickEventHandler)
-      ix = ContextMenu.MenuItems.Add(lMenuItem)
+      ContextMenu.MenuItems.Add(lMenuItem)
     End Sub
 
     Private Sub MenuItem_Click(ByVal sender As Object, ByVal e As EventArgs)
@@ -245,8 +244,7 @@ Namespace NavigationArea
       If (IntPtr.Size = 8) Then
         Return GetWindowLongPtr64(hWnd, nIndex)
       Else
-        Dim tmp As IntPtr = New IntPtr(GetWindowLong32(hWnd, nIndex))
-        Return tmp
+        Return New IntPtr(GetWindowLong32(hWnd, nIndex))
       End If
     End Function
 
@@ -255,8 +253,7 @@ Namespace NavigationArea
       If (IntPtr.Size = 8) Then
         Return SetWindowLongPtr64(hWnd, nIndex, dwStyle)
       Else
-        Dim tmp As IntPtr = New IntPtr(SetWindowLong32(hWnd, nIndex, dwStyle.ToInt32))
-        Return tmp
+        Return New IntPtr(SetWindowLong32(hWnd, nIndex, dwStyle.ToInt32))
       End If
     End Function
 
@@ -294,7 +291,7 @@ Namespace NavigationArea
         ' Images are replaced in place using the enum value as the index. This requires the list
         ' to already hold an image at every such index.
         For Each vGroupTreeNodeStates As GroupTreeNodeStates In [Enum].GetValues(GetType(GroupTreeNodeStates))
-          ImageList.Images.Item(CInt(vGroupTreeNodeStates)) = _
+          ImageList.Images.Item(vGroupTreeNodeStates) = _
             lcComponents.GetTreeNodeImage(vGroupTreeNodeStates)
         Next vGroupTreeNodeStates
       End Using
@@ -345,22 +342,22 @@ Namespace NavigationArea
       ' Index is the item's position in its parent menu, not an identifier stored on the item.
       Select Case aMenuItem.Index
 
-        Case CInt(MenuItemsId.ReadAll)
+        Case MenuItemsId.ReadAll
           Return GuiCommunicationRequest.ReadAll
 
-        Case CInt(MenuItemsId.ReadNodeAndChilds)
+        Case MenuItemsId.ReadNodeAndChilds
           Return GuiCommunicationRequest.ReadNodeChilds
 
-        Case CInt(MenuItemsId.ReadNodeOnly)
+        Case MenuItemsId.ReadNodeOnly
           Return GuiCommunicationRequest.ReadNodeOnly
 
-        Case CInt(MenuItemsId.WriteAll)
+        Case MenuItemsId.WriteAll
           Return GuiCommunicationRequest.WriteAll
 
-        Case CInt(MenuItemsId.WriteNodeAndChilds)
+        Case MenuItemsId.WriteNodeAndChilds
           Return GuiCommunicationRequest.WriteNodeChilds
 
-        Case CInt(MenuItemsId.WriteNodeOnly)
+        Case MenuItemsId.WriteNodeOnly
           Return GuiCommunicationRequest.WriteNodeOnly
       End Select
 
