@@ -581,10 +581,10 @@ Public Class CApplicationArea
 
   End Function
 
-  Private Sub UpdateOnlineLabelColor(ByVal aCommnuciationSet As Boolean)
+  Private Sub UpdateOnlineLabelColor(ByVal aCommunicationSet As Boolean)
     If Not Me.m_OnlineLabel Is Nothing Then
       ' The online colour shows only while communication is set.
-      If aCommnuciationSet Then
+      If aCommunicationSet Then
         Me.m_OnlineLabel.BackColor = Me.m_OnlineBackColor
       Else
         Me.m_OnlineLabel.BackColor = Color.Transparent
